@@ -7,8 +7,6 @@ Imports Microsoft.Win32
 Partial Public Class StimulusWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents DGTest As Global.System.Windows.Controls.DataGrid
-
     Dim NumberofRows As Integer
     Dim Length As String
     Dim SelectionRestrictions As String

@@ -239,26 +239,6 @@ Partial Public Class StimulusWindow
     'Loading Window object
     Dim LoadingWindow As New LoadingWindow
 
-    Friend WithEvents Grid1 As Global.System.Windows.Controls.Grid
-
-    Friend WithEvents Label_Number As Global.System.Windows.Controls.Label
-
-    Friend WithEvents Label_Trial As Global.System.Windows.Controls.Label
-
-    Friend WithEvents DG1 As Global.System.Windows.Controls.DataGrid
-
-    Friend WithEvents Image1 As Global.System.Windows.Controls.Image
-
-    Friend WithEvents TextBlock_Word As Global.System.Windows.Controls.TextBlock
-
-    Friend WithEvents Image2 As Global.System.Windows.Controls.Image
-
-    Friend WithEvents Label_Timer As Global.System.Windows.Controls.Label
-
-    Friend WithEvents LBLCuePrompt As Global.System.Windows.Controls.Label
-
-    Friend WithEvents Label_Aux_MSG As Global.System.Windows.Controls.Label
-
     Public Sub New(ByVal Name As String, ByVal LevelNumber As Integer, ByVal OrderType As String, ByVal r1 As String, ByVal r2 As String, ByVal r3 As String, ByVal r4 As String, ByVal r5 As String, ByVal r6 As String, ByVal r7 As String, ByVal r8 As String, ByVal r9 As String, ByVal r10 As String, ByVal r11 As String, ByVal r12 As String, ByVal SessionNumberINT As Integer, ByVal TreatmentORProbeNumberINT As Integer, ByVal IsSessionTreatMentORProbe As String, ByVal OverallSessionNumberINT As Integer, ByVal Self_EvalYN As Boolean, ByVal SimulatedRun As Boolean, ByVal PercentCorrectSimulation As Integer, Optional ByVal SessionTypeResult As String = "", Optional ByVal BiofeedbackPromptfreq As String = "")
 
 

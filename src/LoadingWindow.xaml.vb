@@ -1,0 +1,2 @@
+Public Class LoadingWindow
+End Class
