@@ -287,6 +287,7 @@ Partial Public Class StimulusWindow
         BiofeedbackPrompt = BiofeedbackPromptfreq
         SimulatedRunTF = SimulatedRun
         PercentCorrectSim = PercentCorrectSimulation
+        LoadingWindow.Show()
     End Sub
 
     Private Sub StimulusWindow_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
