@@ -26,7 +26,8 @@ Partial Public Class StimulusWindow
 
     ''' <summary>
     ''' Acts on a key by what the window shows (TypeofMSG). A key that doesn't apply there does
-    ''' nothing; a scored or closed message clears TypeofMSG, so a second key can't skip a trial.
+    ''' nothing, and Advance clears TypeofMSG until the next word shows, so a stray key between
+    ''' trials can't skip one.
     ''' </summary>
     Public Sub KeyPress(Key As String)
         If EndTrialsTF Then
@@ -43,14 +44,10 @@ Partial Public Class StimulusWindow
                 Input()
             End If
         ElseIf TypeofMSG = "Prompt" Then
-            If Key = "Space" Then
-                TypeofMSG = ""
-                Input()
-            End If
+            If Key = "Space" Then Input()
         ElseIf TypeofMSG = "Break" Then
-            ' A timed break ends early with S; one without a break time asks for Space.
-            If Key = "S" Or (Key = "Space" And Not InBreak) Then
-                TypeofMSG = ""
+            ' S ends a running break early; a break with no break time ends with Space or S.
+            If (Key = "S" And InBreak) Or (BreakTime = 0 And (Key = "Space" Or Key = "S")) Then
                 EndBreaktimer()
                 Input()
             End If
@@ -62,7 +59,6 @@ Partial Public Class StimulusWindow
                 Else
                     Response = Key
                 End If
-                TypeofMSG = ""
                 FirstTrial = False
                 Input()
             End If
@@ -180,6 +176,7 @@ Partial Public Class StimulusWindow
         CompletedSixthFeedback = False
         SelfEvalMSGPrompt = False
         Self_Eval_Response = ""
+        TypeofMSG = ""
     End Sub
 
     ''' <summary>
