@@ -1,5 +1,3 @@
-Imports System.Windows.Media.Imaging
-
 Partial Public Class StimulusWindow
     Inherits System.Windows.Window
 

@@ -1,5 +1,3 @@
-Imports Challenge_Pre_release
-
 Public Class CSVTests
 
     Private ReadOnly Csv As New CSV

@@ -1,7 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
-Imports Challenge_Pre_release
-
 Public Class ErrorReportTests
 
     Private Const Site As String = "/reporting/errorreport.php"
