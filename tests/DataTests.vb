@@ -1,5 +1,3 @@
-Imports Challenge_Pre_release
-
 ' The shipped data, read from the repository with the program's own CSV class.
 Public Class DataTests
 
