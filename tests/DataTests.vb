@@ -120,4 +120,18 @@ Public Class DataTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub TheProgramEmbedsTheDataZipThatStartUpExtracts()
+        ' SaveToDisk takes the first resource whose name holds "files.zip"; ExtractFiles unzips it into AppData.
+        Dim Program As Reflection.Assembly = GetType(CSV).Assembly
+        Dim Name As String = Program.GetManifestResourceNames().First(Function(n) n.ToLower.Contains("files.zip"))
+        Using Zip As New IO.Compression.ZipArchive(Program.GetManifestResourceStream(Name))
+            Dim Entries = Zip.Entries.Select(Function(e) e.FullName.Replace("\", "/")).ToList()
+            For Each Folder As String In DataFolders()
+                Assert.Contains(Folder & "/wordlist.csv", Entries)
+            Next
+            Assert.Contains("Default/levels.csv", Entries)
+        End Using
+    End Sub
+
 End Class
