@@ -1,20 +1,18 @@
 ' Stands in for the program's web server at reporting.example, which can't be had:
 '   GET  /CPP/download/version.xml      the update check's file (My.Application.Website & "download/version.xml", Updater)
 '   POST /reporting/errorreport.php     the error reports (ErrorReportSite, ErrorReport.GenerateReport)
-' Run: dotnet run --project stubs/ReportServer -- <version> [port] [download URL]
+' Run: dotnet run --project stubs/ReportServer -- <version> [port]
 '   version       the version on offer, e.g. 1.0.0.1
 '   port          default 80, since the program's URLs have none
-'   download URL  row 2 of version.xml; default http://<host asked>/CPP/download/CPPSetup.exe
 Module Program
 
     Sub Main(args As String())
         If args.Length < 1 Then
-            Console.WriteLine("usage: ReportServer <version> [port] [download URL]")
+            Console.WriteLine("usage: ReportServer <version> [port]")
             Return
         End If
         Dim Version As String = args(0)
         Dim Port As String = If(args.Length > 1, args(1), "80")
-        Dim DownloadURL As String = If(args.Length > 2, args(2), "")
 
         Dim Listener As New HttpListener
         Listener.Prefixes.Add("http://+:" & Port & "/")
@@ -28,7 +26,7 @@ Module Program
             Console.WriteLine(Request.HttpMethod & " " & Request.Url.AbsolutePath)
 
             If Request.HttpMethod = "GET" And Request.Url.AbsolutePath = "/CPP/download/version.xml" Then
-                Dim URL As String = If(DownloadURL <> "", DownloadURL, "http://" & Request.Url.Authority & "/CPP/download/CPPSetup.exe")
+                Dim URL As String = "http://" & Request.Url.Authority & "/CPP/download/CPPSetup.exe"
                 Response.ContentType = "text/xml"
                 VersionData(Version, URL).WriteXml(Response.OutputStream, XmlWriteMode.WriteSchema)
             ElseIf Request.HttpMethod = "POST" And Request.Url.AbsolutePath = "/reporting/errorreport.php" Then
