@@ -90,8 +90,9 @@ Public Class DataTests
     End Sub
 
     <Fact>
-    Public Sub EveryLevelsComplexityTypeIsMappedAndFindsWords()
-        ' Complexity_Type -> the words PopulateDataSets puts in the set it names, with all twelve R types chosen.
+    Public Sub EveryLevelsComplexityTypeIsMappedAndFindsWordsOfEachRType()
+        ' Complexity_Type -> the words PopulateDataSets puts in the set it names; a session with any one R type chosen
+        ' needs a word of it there (unstressed vocalic R, VU, has no one-syllable word).
         Dim Plain As Func(Of DataRow, Boolean) = Function(w) CStr(w("Complexity")) <> "syllable" And CStr(w("Complexity")) <> "nonword"
         Dim Sets As New Dictionary(Of String, Func(Of DataRow, Boolean)) From {
             {"nonword", Function(w) CStr(w("Length")) = "1_syll" And CStr(w("Complexity")) = "nonword"},
@@ -111,7 +112,10 @@ Public Class DataTests
                 Assert.Equal(CStr(i + 1), CStr(Level("Level")))
                 Dim ComplexityType As String = CStr(Level("Complexity_Type"))
                 Assert.True(Sets.ContainsKey(ComplexityType), Folder & ": " & ComplexityType)
-                Assert.True(Words.Rows.Cast(Of DataRow).Any(Function(w) Sets(ComplexityType).Invoke(w) And RTypes.Contains(CStr(w("Target")))), Folder & ": " & ComplexityType)
+                Dim OneSyllable As Boolean = {"nonword", "syllable", "1_syll simple", "1_syll competing"}.Contains(ComplexityType)
+                For Each RType As String In RTypes.Where(Function(r) r <> "VU" Or Not OneSyllable)
+                    Assert.True(Words.Rows.Cast(Of DataRow).Any(Function(w) Sets(ComplexityType).Invoke(w) And CStr(w("Target")) = RType), Folder & ": " & ComplexityType & ", " & RType)
+                Next
                 If CStr(Level("Type")) = "Sentence" Or CStr(Level("Type")) = "Phrase" Then Assert.True(Sentences > 0)
                 For Each Col As String In {"Start", "Up", "Down", "Continue"}
                     Assert.NotEqual("", CStr(Level(Col)))
