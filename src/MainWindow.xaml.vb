@@ -91,6 +91,20 @@ Public Class MainWindow
         Dim TreatmentORProbe As String = SessionTypeRow("SessionType")
         ' WriteData stores ProbeTF, so probe rows read "True" and treatment rows "False".
         Dim ProbeText As String = If(TreatmentORProbe = "Probe", "True", "False")
+        If TreatmentORProbe <> "Probe" And ListboxRTypes.SelectedItems.Count = 0 Then
+            MsgBox("Please select at least one R type.", MsgBoxStyle.Information)
+            Exit Sub
+        End If
+        ' The session reads levels 1 to the row count of its levels file.
+        Dim LevelsFile As String = My.Application.DefaultFolder & My.Application.LevelsFile
+        If TreatmentORProbe <> "Probe" Then LevelsFile = My.Application.AppDataPath & ShortName & "\" & My.Application.LevelsFile
+        Dim LevelsDataSet As New DataSet
+        My.Application.CSV.ReadCSVintoDataset(LevelsFile, LevelsDataSet, 0)
+        Dim Level As Integer
+        If Not Integer.TryParse(TXTBoxLevel.Text, Level) Or Level < 1 Or Level > LevelsDataSet.Tables(0).Rows.Count Then
+            MsgBox("Please enter a level from 1 to " & LevelsDataSet.Tables(0).Rows.Count & ".", MsgBoxStyle.Information)
+            Exit Sub
+        End If
 
         ' Each number is one more than the highest already in Results.csv. Val of an empty cell is
         ' 0, so empty cells leave the number at 1.
@@ -123,7 +137,7 @@ Public Class MainWindow
         Next
 
         ' "-1" leaves BiofeedbackPrompt to be read from the session type.
-        Dim Stimulus As New StimulusWindow(Profile, CInt(Val(TXTBoxLevel.Text)), ComboboxOrder.SelectedItem,
+        Dim Stimulus As New StimulusWindow(Profile, Level, ComboboxOrder.SelectedItem,
                                            r(0), r(1), r(2), r(3), r(4), r(5), r(6), r(7), r(8), r(9), r(10), r(11),
                                            SessionNumber, TreatmentORProbeNumber, TreatmentORProbe, OverallSessionNumber,
                                            CheckBoxSelfEval.IsChecked, CheckBoxSimulated.IsChecked, CInt(ComboboxPercent.SelectedItem),

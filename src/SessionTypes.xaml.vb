@@ -101,6 +101,8 @@ Public Class SessionTypes
         Next
 
         My.Application.SessionTypesDataset.Tables(0).Rows(count)(SelectedVariable) = TXTBoxValue.Text
+        ' A new Long Name is kept, so the lookups above still find this row.
+        SelectedSessionType = My.Application.SessionTypesDataset.Tables(0).Rows(count)("Long Name")
         ' The edit is committed in memory before the file write, so the table keeps it even if
         ' writing fails.
         My.Application.SessionTypesDataset.AcceptChanges()

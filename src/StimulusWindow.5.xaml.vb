@@ -173,6 +173,7 @@ Partial Public Class StimulusWindow
         CompletedFifthFeedback = False
         CompletedSixthFeedback = False
         SelfEvalMSGPrompt = False
+        Self_EvalMSG_YN = "N"
         Self_Eval_Response = ""
         TypeofMSG = ""
     End Sub
@@ -305,13 +306,13 @@ Partial Public Class StimulusWindow
     End Sub
 
     ''' <summary>
-    ''' PureToneTrial 99 gives one tone at a random trial of the coming block still to come; N gives
+    ''' PureToneTrial 99 gives one tone at a random trial of the coming block past its first; N gives
     ''' a tone every Nth trial of the session; 0 none.
     ''' </summary>
     Public Sub RandomizePuretone()
         PureToneList_Random.Clear()
         If PureToneTrial = 99 Then
-            Dim Trials As List(Of Integer) = ComingBlockTrials().FindAll(Function(t) t > Iteration)
+            Dim Trials As List(Of Integer) = ComingBlockTrials().FindAll(Function(t) t > Math.Max(Iteration, 1))
             If Trials.Count > 0 Then PureToneList_Random.Add(Trials(RandomGen.Next(Trials.Count)))
         ElseIf PureToneTrial > 0 Then
             For Trial As Integer = PureToneTrial To TotalTrials_Session Step PureToneTrial

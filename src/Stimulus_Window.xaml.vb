@@ -404,6 +404,12 @@ Partial Public Class StimulusWindow
             ELapsedTimer.IsEnabled = False
             Dim Values As System.Windows.Forms.DialogResult = System.Windows.Forms.MessageBox.Show("Your session has exceeded the time limit. Would you to like exit? Press 'Yes' to exit. Press 'No' to continue the session.", "Time Limit Exceeded", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Information)
             If Values = System.Windows.Forms.DialogResult.Yes Then
+                ' A trial shown but not yet scored is dropped, so the session ends on its last scored
+                ' trial.
+                If IsDBNull(My.Application.OutputDataSet.Tables(0).Rows(Iteration - 1).Item(My.Application.ColResponse)) Then
+                    Iteration -= 1
+                    My.Application.OutputDataSet.Tables(0).Rows.RemoveAt(Iteration)
+                End If
                 EndTrials()
             End If
 
