@@ -118,8 +118,12 @@ Partial Public Class StimulusWindow
         Dim OrderNextSession As String
         Dim Accuracy As String
 
-        ' Clearing this first stops UITimer_Tick from pressing keys on the end screen.
+        ' Clearing this first stops UITimer_Tick from pressing keys on the end screen. The session
+        ' timer and a running break stop here too, so neither can end the session again or show a
+        ' word over the summary.
         SimulatedRunTF = False
+        ELapsedTimer.Stop()
+        If BreakTimer.IsEnabled Then EndBreaktimer()
 
         AnyKey = True
         DetermineOrderForNextSession(OrderNextSession)
