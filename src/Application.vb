@@ -250,6 +250,8 @@ Class Application
         Dim splash As Splash = New Splash
         ' Sleeps the calling thread for two seconds before hiding.
         splash.Show()
+        ' Lets the dispatcher render the splash before this thread sleeps.
+        splash.Dispatcher.Invoke(New Action(Sub() splash.UpdateLayout()), System.Windows.Threading.DispatcherPriority.Background)
 
         ' Have the current thread sleep for 2 seconds
         Thread.Sleep(2000)
@@ -987,7 +989,11 @@ Class Application
             Start = Start + 1
         Next
 
-        ACC = (SUM / Number) * 100
+        If Number > 0 Then
+            ACC = (SUM / Number) * 100
+        Else
+            ACC = 0
+        End If
 
     End Sub
     ''' <summary>

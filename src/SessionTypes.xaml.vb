@@ -40,6 +40,8 @@ Public Class SessionTypes
     End Sub
 
     Private Sub ListboxSessionTypes_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles ListboxSessionTypes.SelectionChanged
+        ' Clearing the list (LoadListbox) leaves no selected item.
+        If ListboxSessionTypes.SelectedItem Is Nothing Then Exit Sub
         SelectedSessionType = ListboxSessionTypes.SelectedItem.ToString
         LBLSessionType.Content = "Session Type: " & SelectedSessionType
 
@@ -53,6 +55,7 @@ Public Class SessionTypes
     End Sub
 
     Private Sub ListboxValues_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles ListboxValues.SelectionChanged
+        If ListboxValues.SelectedItem Is Nothing Then Exit Sub
         SelectedVariable = ListboxValues.SelectedItem.ToString
         If SelectedSessionType <> Nothing Then
             UpdateLabel()

@@ -204,8 +204,9 @@ Partial Public Class StimulusWindow
         Dim FieldIndex As Integer = 0
         ' Splits the semicolon-separated field list. For "Word;Score" (length 10), index 4 gives
         ' Substring(0, 4) = "Word" and index 9 gives Substring(5, 5) = "Score". Two semicolons in
-        ' a row give an empty field name.
-        For Each c In CustomResultsOutput
+        ' a row give an empty field name. An empty CustomResultsFile cell reads as Nothing, which
+        ' splits into no fields and writes no file.
+        For Each c In If(CustomResultsOutput, "")
             If c = ";" Then
                 Dim FName As String = CustomResultsOutput.Substring(Start, FieldIndex - Start)
                 FieldNames.Add(FName)

@@ -239,7 +239,7 @@ Partial Public Class StimulusWindow
     'Loading Window object
     Dim LoadingWindow As New LoadingWindow
 
-    Public Sub New(ByVal Name As String, ByVal LevelNumber As Integer, ByVal OrderType As String, ByVal r1 As String, ByVal r2 As String, ByVal r3 As String, ByVal r4 As String, ByVal r5 As String, ByVal r6 As String, ByVal r7 As String, ByVal r8 As String, ByVal r9 As String, ByVal r10 As String, ByVal r11 As String, ByVal r12 As String, ByVal SessionNumberINT As Integer, ByVal TreatmentORProbeNumberINT As Integer, ByVal IsSessionTreatMentORProbe As String, ByVal OverallSessionNumberINT As Integer, ByVal Self_EvalYN As Boolean, ByVal SimulatedRun As Boolean, ByVal PercentCorrectSimulation As Integer, Optional ByVal SessionTypeResult As String = "", Optional ByVal BiofeedbackPromptfreq As String = "")
+    Public Sub New(ByVal Name As String, ByVal LevelNumber As Integer, ByVal OrderType As String, ByVal r1 As String, ByVal r2 As String, ByVal r3 As String, ByVal r4 As String, ByVal r5 As String, ByVal r6 As String, ByVal r7 As String, ByVal r8 As String, ByVal r9 As String, ByVal r10 As String, ByVal r11 As String, ByVal r12 As String, ByVal SessionNumberINT As Integer, ByVal TreatmentORProbeNumberINT As Integer, ByVal IsSessionTreatMentORProbe As String, ByVal OverallSessionNumberINT As Integer, ByVal Self_EvalYN As Boolean, ByVal SimulatedRun As Boolean, ByVal PercentCorrectSimulation As Integer, Optional ByVal SessionTypeResult As String = "", Optional ByVal BiofeedbackPromptfreq As String = "-1")
 
 
         ' Initialize all variables (from constructor)
@@ -283,7 +283,8 @@ Partial Public Class StimulusWindow
             OverallSessionNumber = OverallSessionNumberINT
         End If
         Self_Eval = Self_EvalYN
-        ' This always overwrites the -1 field default with the converted argument.
+        ' This always overwrites the -1 field default with the converted argument; an omitted
+        ' argument is "-1" too, so the session type's value is read.
         BiofeedbackPrompt = BiofeedbackPromptfreq
         SimulatedRunTF = SimulatedRun
         PercentCorrectSim = PercentCorrectSimulation
@@ -394,9 +395,9 @@ Partial Public Class StimulusWindow
         ' Forces layout now so the new time is measured before the dispatcher returns.
         Label_Timer.UpdateLayout()
 
-        ' Elapsed.Minutes counts whole minutes, so with TimeLimit 5 the prompt comes at 05:00, not
-        ' during 04:59. A TimeLimit of 0 prompts on the first tick.
-        If SessionStopWatch.Elapsed.Minutes >= TimeLimit Then
+        ' TotalMinutes counts past the hour, so with TimeLimit 5 the prompt comes at 05:00, not
+        ' during 04:59, and with 90 after an hour and a half. A TimeLimit of 0 prompts on the first tick.
+        If SessionStopWatch.Elapsed.TotalMinutes >= TimeLimit Then
             ' Stop ticking before the message box opens. Its modal loop keeps pumping dispatcher
             ' messages, so later ticks would open more boxes on top of it. Choosing No leaves the
             ' timer off, so the prompt comes only once and the label stops updating. The stopwatch

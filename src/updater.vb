@@ -18,7 +18,7 @@ Public Class Updater
 
     Dim UpdaterDataSet As New DataSet
 
-    Dim VersionNoNew As Integer
+    Dim VersionNoNew As Version
 
 
     Public Sub CheckForUpdatesToolStrip()
@@ -37,14 +37,14 @@ Public Class Updater
 
 
     Public Sub CheckVersionStatus()
-        Dim VersionNoOld As Integer
+        Dim VersionNoOld As Version
 
         'Populate current information into Dataset
         CreateUpdaterDataSet()
 
 
         'get current Version number before any updates occur
-        VersionNoOld = UpdaterDataSet.Tables(0).Rows(0).Item(0)
+        VersionNoOld = New Version(UpdaterDataSet.Tables(0).Rows(0).Item(0))
 
 
         UpDateAvailable = False
@@ -52,7 +52,7 @@ Public Class Updater
             UpdaterDataSet.Reset()
             UpdaterDataSet.ReadXml(My.Application.AppDataPath & "\version.xml", XmlReadMode.ReadSchema)
             'populate the updater dataset with new information from the XML file
-            VersionNoNew = UpdaterDataSet.Tables(0).Rows(0).Item(0)
+            VersionNoNew = New Version(UpdaterDataSet.Tables(0).Rows(0).Item(0))
             URLDownload = UpdaterDataSet.Tables(0).Rows(2).Item(1) 'Load in the Download URL from the online file
             'compare the current version to the newer version
 
@@ -135,11 +135,10 @@ Public Class Updater
                         End Try
 
 
-                        'copy updateapp
-                        My.Computer.FileSystem.CopyFile(My.Application.Info.DirectoryPath.ToString & UpdaterAppName, My.Application.AppDataPath & UpdaterAppName)
-
-                        'launch update app
+                        'copy updateapp and launch it
                         Try
+                            My.Computer.FileSystem.CopyFile(My.Application.Info.DirectoryPath.ToString & UpdaterAppName, My.Application.AppDataPath & UpdaterAppName)
+
                             ' Start the child process.
                             Dim p As New Process()
                             Dim pi = New ProcessStartInfo(My.Application.AppDataPath & UpdaterAppName)
@@ -148,7 +147,7 @@ Public Class Updater
                             End
 
                         Catch ex As Exception
-
+                            MsgBox("The update could not be started: " & ex.Message, MsgBoxStyle.Exclamation, My.Application.Info.ProductName)
                         End Try
 
                     Case System.Windows.MessageBoxResult.Cancel
@@ -276,19 +275,10 @@ Public Class Updater
     Public Sub LoadVersionInfoIntoTable(ByVal VersionString As String)
         'Gets information about Current Version
 
-        Dim VersionNoString As String = ""
+        'load in Current Version Number, with its dots, so that 1.10 compares as newer than 1.9
+        UpdaterDataSet.Tables(0).Rows(0).Item(0) = VersionString
 
-        'load in Current Version Number
-        For Each Ch As Char In VersionString
-
-            If Ch <> "." Then
-                VersionNoString = VersionNoString & Ch
-            End If
-        Next
-
-        UpdaterDataSet.Tables(0).Rows(0).Item(0) = VersionNoString
-
-        VersionNoNew = VersionNoString
+        VersionNoNew = New Version(VersionString)
     End Sub
 
 End Class

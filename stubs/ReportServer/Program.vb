@@ -46,13 +46,13 @@ Module Program
     End Sub
 
     ' The table Updater.DumpVersionInfo writes: string columns Var1, Var2, ID; row 0 holds the
-    ' version without dots, row 2 the download URL (the two that CheckVersionStatus reads).
+    ' version with its dots, row 2 the download URL (the two that CheckVersionStatus reads).
     Function VersionData(Version As String, URL As String) As DataSet
         Dim VersionTable As New DataTable()
         VersionTable.Columns.Add("Var1", GetType(String))
         VersionTable.Columns.Add("Var2", GetType(String))
         VersionTable.Columns.Add("ID", GetType(String))
-        VersionTable.Rows.Add(Version.Replace(".", ""), "", "1")
+        VersionTable.Rows.Add(Version, "", "1")
         VersionTable.Rows.Add("SetupFileLocation", "", "2")
         VersionTable.Rows.Add("URL", URL, "3")
         VersionTable.Rows.Add("ApplicationName", "ChallengePrerelease", "4")
