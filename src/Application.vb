@@ -268,14 +268,14 @@ Class Application
         Try
             Dim folderInfo As New System.IO.DirectoryInfo(Folder)
             Dim folderACL As System.Security.AccessControl.DirectorySecurity = folderInfo.GetAccessControl
-            Dim AccUsr As String = System.Environment.UserDomainName & "\" & System.Environment.UserName.ToString
+            Dim AccUsr As String = System.Environment.UserDomainName & "\" & System.Environment.UserName
             ' Grants the current Windows user full control of the folder. On failure the app keeps
             ' running after the message and report.
             folderACL.AddAccessRule(New FileSystemAccessRule(AccUsr, FileSystemRights.FullControl, AccessControlType.Allow))
             System.IO.Directory.SetAccessControl(Folder, folderACL)
         Catch er As Exception
             MsgBox("You are running " + My.Application.Info.ProductName + " under a user account with limited permissions.  For best performance, plase restart the application under a less restrictive user account or 'run this program as an Administrator.'", MsgBoxStyle.Information)
-            ErrorReport.GenerateReport(er.Message.ToString, er.ToString, ErrorReportSite, "")
+            ErrorReport.GenerateReport(er.Message, er.ToString, ErrorReportSite, "")
 
         End Try
 
@@ -285,7 +285,7 @@ Class Application
         Dim trace As StackTrace = New StackTrace()
         Dim i = trace.GetFrame(0).GetFileLineNumber
         ' e.Handled is left False, so WPF still shuts the application down after the report.
-        ErrorReport.GenerateReport(e.Exception.ToString, e.Exception.Message.ToString, ErrorReportSite, i)
+        ErrorReport.GenerateReport(e.Exception.ToString, e.Exception.Message, ErrorReportSite, i)
     End Sub
 
     Public Sub LoadDefaultSetup()
@@ -446,7 +446,7 @@ Class Application
                             ExtractFiles()
                         Catch ex As Exception
                             MsgBox("Error creating Appdata folder. Please restart the program.", MsgBoxStyle.Critical)
-                            ErrorReport.GenerateReport(ex.ToString, ex.Message.ToString, ErrorReportSite, "")
+                            ErrorReport.GenerateReport(ex.ToString, ex.Message, ErrorReportSite, "")
                             End
                         End Try
                     End If

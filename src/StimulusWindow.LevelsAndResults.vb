@@ -185,7 +185,7 @@ Partial Public Class StimulusWindow
             OutputMethod = "Custom Results"
         End If
         If CustomResults <> Nothing Then
-            OutputCustomResultsFile("All", CustomResults, (OutputMethod))
+            OutputCustomResultsFile("All", CustomResults, OutputMethod)
         End If
 
 

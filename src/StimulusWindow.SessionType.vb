@@ -103,7 +103,7 @@ Partial Public Class StimulusWindow
         ' empty item, but a leading or doubled ";" adds "". Items are not trimmed.
         For Each c As Char In ModelPrompt_Conditions
 
-            If CType(c, String) = ";" Then
+            If c = ";" Then
                 conditionname = ModelPrompt_Conditions.Substring(NameStartIndex, NameEndIndex - NameStartIndex)
                 ' The list is appended to and never cleared here, so calling this twice duplicates
                 ' every condition.
@@ -130,7 +130,7 @@ Partial Public Class StimulusWindow
         OutputList.Clear()
         For Each c As Char In TextString
 
-            If CType(c, String) = ";" Then
+            If c = ";" Then
                 conditionname = TextString.Substring(NameStartIndex, NameEndIndex - NameStartIndex)
                 OutputList.Add(conditionname.Trim)
                 NameStartIndex = NameEndIndex + 1

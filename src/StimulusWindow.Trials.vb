@@ -47,7 +47,7 @@ Partial Public Class StimulusWindow
 
         ' IsMultiple is tested on Iteration - 1 because Iteration was already incremented. With
         ' BlockSize 10 this matches trials 11, 21 and so on.
-        If My.Application.IsMultiple((Iteration - 1), BlockSize) Then
+        If My.Application.IsMultiple(Iteration - 1, BlockSize) Then
             StartofBlock = Iteration
         End If
 
@@ -82,12 +82,12 @@ Partial Public Class StimulusWindow
         If BiofeedbackPromptType = "Trial" Or BiofeedbackPromptType = "Trial_Non-Random" Then
             ' A new schedule is only drawn when the previous one has been used up, so leftover
             ' entries carry over into the next block.
-            If My.Application.IsMultiple((Iteration - 1), BlockSize) And BioFeedbackPromptList.Count = 0 Then
+            If My.Application.IsMultiple(Iteration - 1, BlockSize) And BioFeedbackPromptList.Count = 0 Then
                 RandomizeBiofeedbackPrompts(0)
             End If
         End If
 
-        If PureToneList_Random.Count = 0 And My.Application.IsMultiple((Iteration - 1), BlockSize) Then
+        If PureToneList_Random.Count = 0 And My.Application.IsMultiple(Iteration - 1, BlockSize) Then
             If PureToneTrial <> Nothing Then
                 If PureToneTrial = 99 Then
                     RandomizePuretone()
@@ -95,7 +95,7 @@ Partial Public Class StimulusWindow
             End If
         End If
 
-        If My.Application.IsMultiple((Iteration - 1), BlockSize) And KPFeedbackList_Random.Count = 0 Then
+        If My.Application.IsMultiple(Iteration - 1, BlockSize) And KPFeedbackList_Random.Count = 0 Then
             RandomizeKPFeedbacks()
             ' CurrentLevel is 1-based, so its level row is CurrentLevel - 1.
             If StimuliLevelsDataSet.Tables(0).Rows(CurrentLevel - 1).Item("Self_Eval") = "RANDOM_KP" Then
@@ -104,7 +104,7 @@ Partial Public Class StimulusWindow
 
         End If
 
-        If My.Application.IsMultiple((Iteration - 1), BlockSize) And KRFeedbackList_Random.Count = 0 Then
+        If My.Application.IsMultiple(Iteration - 1, BlockSize) And KRFeedbackList_Random.Count = 0 Then
             RandomizeKRFeedbacks()
             ' This depends on the list RandomizeKRFeedbacks has just built, so the two calls must
             ' stay in this order.
@@ -116,7 +116,7 @@ Partial Public Class StimulusWindow
     Sub EndTrials()
 
         Dim OrderNextSession As String
-        Dim Accuracy As String
+        Dim Result As String
 
         ' Clearing this first stops UITimer_Tick from pressing keys on the end screen. The session
         ' timer and a running break stop here too, so neither can end the session again or show a
@@ -127,9 +127,9 @@ Partial Public Class StimulusWindow
 
         AnyKey = True
         DetermineOrderForNextSession(OrderNextSession)
-        DetermineAccuracy(Accuracy)
-        ' This runs after DetermineAccuracy because it takes the Accuracy value computed there.
-        MoveUpDownContinuePause(Accuracy)
+        DetermineAccuracy(Result)
+        ' This runs after DetermineAccuracy because it takes the Result computed there.
+        MoveUpDownContinuePause(Result)
 
         Label_Trial.Content = ""                                                        'Reset Trial Number
         DG1.Visibility = Visibility.Hidden
@@ -463,7 +463,7 @@ Partial Public Class StimulusWindow
         If ImageLoc <> "" Then
             Try
 
-                Image1.Source = CType(New BitmapImage(New Uri(My.Application.ImagesFolder & Source, UriKind.Absolute)), ImageSource)
+                Image1.Source = New BitmapImage(New Uri(My.Application.ImagesFolder & Source, UriKind.Absolute))
             Catch Ex As Exception
                 ' An image that fails to load leaves the picture blank instead of stopping the
                 ' trial.

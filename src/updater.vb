@@ -137,7 +137,7 @@ Public Class Updater
 
                         'copy updateapp and launch it
                         Try
-                            My.Computer.FileSystem.CopyFile(My.Application.Info.DirectoryPath.ToString & UpdaterAppName, My.Application.AppDataPath & UpdaterAppName)
+                            My.Computer.FileSystem.CopyFile(My.Application.Info.DirectoryPath & UpdaterAppName, My.Application.AppDataPath & UpdaterAppName)
 
                             ' Start the child process.
                             Dim p As New Process()
