@@ -319,12 +319,6 @@ Class Application
 
 
         '
-        ' Fill LEVELS dataset
-        '
-        CSV.ReadCSVintoDataset(DefaultFolder & LevelsFile, LevelsDataSet, 0)
-
-
-        '
         ' Fill LEVEL DESCRIPTIVES dataset
         '
         CSV.ReadCSVintoDataset(DefaultFolder & LevelDescriptivesFile, LevelDescriptivesDataSet, 0)
@@ -365,11 +359,11 @@ Class Application
         '       - Same nubmer: then pass
         '       - Different number: save default file to appdata. This will overwrite existing appdata file
         If Not TMPDset.Tables(0).Columns.Count = SessionTypesDataset.Tables(0).Columns.Count Then
-            My.Computer.FileSystem.WriteAllText(AppDataPath + "session types.csv", My.Resources.session_types, False, System.Text.Encoding.UTF8)
+            My.Computer.FileSystem.WriteAllText(SessionTypesFile, My.Resources.session_types, False, System.Text.Encoding.UTF8)
         Else
             For i As Integer = 0 To TMPDset.Tables(0).Columns.Count - 1
                 If Not TMPDset.Tables(0).Columns.Item(i).ColumnName = SessionTypesDataset.Tables(0).Columns.Item(i).ColumnName Then
-                    My.Computer.FileSystem.WriteAllText(AppDataPath + "session types.csv", My.Resources.session_types, False, System.Text.Encoding.UTF8)
+                    My.Computer.FileSystem.WriteAllText(SessionTypesFile, My.Resources.session_types, False, System.Text.Encoding.UTF8)
                     Exit For
                 End If
             Next
@@ -617,7 +611,6 @@ Class Application
     Public Sub AddExtension(ByRef Name As String)
 
         ' Append the extension (".csv") to string
-        Dim Length As Integer = Name.Length
         Name = Name & Ext
 
     End Sub
@@ -1137,7 +1130,6 @@ Class Application
         ' ColName specifies which column to look for "DESC"
 
         Dim RowsCount = DTableRead.Rows.Count
-        Dim RowsCount2 As Integer = RowsCount - 1
         ' Clear DTableWrite
         DTableWrite.Rows.Clear()
 

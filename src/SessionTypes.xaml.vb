@@ -12,7 +12,6 @@ Public Class SessionTypes
         ListboxSessionTypes.Items.Clear()
         ListboxValues.Items.Clear()
 
-        Dim dir As New IO.DirectoryInfo(My.Application.AppDataPath)
         Dim item As String
 
         For Each row As DataRow In My.Application.SessionTypesDataset.Tables(0).Rows

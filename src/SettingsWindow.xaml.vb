@@ -62,9 +62,9 @@ Public Class SettingsWindow
             RandomProbeTF = False
         End If
 
-        ' FontSize is stored as an integer and the items are strings, so ToString is needed to
-        ' match; a stored size not in the list, e.g. 50, leaves nothing selected.
-        Combobox_FontSize.SelectedItem = My.Settings.FontSize.ToString()
+        ' FontSize is stored as a string, as the items are; a stored size not in the list, e.g.
+        ' 50, leaves nothing selected.
+        Combobox_FontSize.SelectedItem = My.Settings.FontSize
         Combobox_FontSize.Focus()
     End Sub
 
@@ -177,7 +177,6 @@ Public Class SettingsWindow
         If FolderBrowserDialog1.ShowDialog() = Forms.DialogResult.OK Then
             ' The path is only shown here and reaches My.Settings when OK or Apply runs.
             TxtBoxSaveFolder.Text = FolderBrowserDialog1.SelectedPath & "\"
-            Dim root As Environment.SpecialFolder = FolderBrowserDialog1.RootFolder
         End If
     End Sub
 End Class

@@ -59,7 +59,6 @@ Partial Public Class StimulusWindow
         '-all (simple & competing & multiple & phrases)
         My.Application.GetFreqModeCompLevelNumbers(CurrentLevel, FrequencyLevelNo, ModeLevelNo, ComplexityLevelNo, StimuliLevelsDataSet)
         For Each row As System.Data.DataRow In StimuliLevelsDataSet.Tables(0).Rows
-            Dim x As String = row("Complexity_Type")
             'dim number= underlying complexity level
             If row("Complexity") = ComplexityLevelNo Then
                 '2_syllable competing 'simple and complex
@@ -231,25 +230,25 @@ Partial Public Class StimulusWindow
             'This line accepts the new columns as a part of the data table
             DSet.Tables(0).AcceptChanges()
             'Import data into data set from output file 
-            For Each row7 As System.Data.DataRow In My.Application.OutputDataSet.Tables(0).Rows
+            For Each row As System.Data.DataRow In My.Application.OutputDataSet.Tables(0).Rows
                 ' Only "False" or "FALSE" turns on filtering. Any other value, including Nothing,
                 ' imports every row.
                 If ReadCustomResultsFromWordlist = "False" Or ReadCustomResultsFromWordlist = "FALSE" Then
-                    Dim DataProbe As Boolean = False
+                    Dim IncludeRow As Boolean = False
                     If Trials = "All" Then
-                        DataProbe = True
-                    ElseIf row7(Trials) = Trials Then
-                        DataProbe = True
+                        IncludeRow = True
+                    ElseIf row(Trials) = Trials Then
+                        IncludeRow = True
                     End If
-                    If DataProbe Then
+                    If IncludeRow Then
                         ' ImportRow matches columns by name, so output columns not listed in the
                         ' field list are left out of the file.
-                        DSet.Tables(0).ImportRow(row7)
+                        DSet.Tables(0).ImportRow(row)
                     End If
                 Else 'READ Custom Results from Wordlist:
-                    DSet.Tables(0).ImportRow(row7)
+                    DSet.Tables(0).ImportRow(row)
                 End If
-            Next row7
+            Next row
             ' The file name ends with CurrentDateTimeFile, so each session writes its own custom
             ' file.
             OutputfileCustom = My.Application.ProfilesFolder & ProfileName & "\" & OutputfileCustom & " - " & CurrentDateTimeFile
@@ -279,11 +278,10 @@ Partial Public Class StimulusWindow
 
 
         'Description: Outputs Total. 
-        Dim OutputFileTotal, OutputFileTotal2 As String
+        Dim OutputFileTotal As String
         OutputFileTotal = My.Application.ProfilesFolder & ProfileName & My.Application.CurrentResults
-        OutputFileTotal2 = My.Application.ProfilesFolder & ProfileName & My.Application.CurrentResults
-        If My.Computer.FileSystem.FileExists(OutputFileTotal2) Then
-            My.Application.CSV.ReadCSVintoDataset(OutputFileTotal2, TempDataSet, 0)
+        If My.Computer.FileSystem.FileExists(OutputFileTotal) Then
+            My.Application.CSV.ReadCSVintoDataset(OutputFileTotal, TempDataSet, 0)
             'This adds the Column Fields  If They are not already present
             My.Application.CheckFormatingofDataTable(TempDataSet.Tables(0))
             Dim TempDataSet_Rows As Integer = TempDataSet.Tables(0).Rows.Count
