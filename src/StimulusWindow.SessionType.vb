@@ -76,7 +76,6 @@ Partial Public Class StimulusWindow
         My.Application.GetinfoFromSessionTypesFile("Short Name", SessionType, "ReadCustomResultsFromWordlist", ReadCustomResultsFromWordlist)
         My.Application.GetinfoFromSessionTypesFile("Short Name", SessionType, "Timer", ShowTimer)
         My.Application.GetinfoFromSessionTypesFile("Short Name", SessionType, "Time_Limit", TimeLimit)
-        My.Application.GetinfoFromSessionTypesFile("Short Name", SessionType, "CuePrompt", CuePrompt)
         My.Application.GetinfoFromSessionTypesFile("Short Name", SessionType, "SyllableCue", SyllableCue)
         My.Application.GetinfoFromSessionTypesFile("Short Name", SessionType, "Self_EvalMSG", Self_EvalMSG)
         My.Application.GetinfoFromSessionTypesFile("Short Name", SessionType, "Self_Eval_Agree1", Self_Eval_Agree1)
@@ -226,7 +225,6 @@ Partial Public Class StimulusWindow
             TypeofMSG = "Prompt"
 
         ElseIf MoveUpDownContinue = "Continue" Then
-            CurrentLevel = CurrentLevel
             RepopulateStimulusDatabase = False
             If CStr(StimuliLevelsDataSet.Tables(0).Rows(CurrentLevel - 1).Item(MoveUpDownContinue)) <> Nothing Then
                 PromptMSG = CStr(StimuliLevelsDataSet.Tables(0).Rows(CurrentLevel - 1).Item(MoveUpDownContinue)) + Close_Prompts
@@ -236,19 +234,16 @@ Partial Public Class StimulusWindow
             TypeofMSG = "Prompt"
 
         ElseIf MoveUpDownContinue = "KRFeedbackPause" Then
-            CurrentLevel = CurrentLevel
             RepopulateStimulusDatabase = False
             PromptMSG = (KRFeedbackMSG + Close_Prompts)
             TypeofMSG = "Prompt"
 
         ElseIf MoveUpDownContinue = "KPFeedbackPause" Then
-            CurrentLevel = CurrentLevel
             RepopulateStimulusDatabase = False
             PromptMSG = (KPFeedbackMSG + Close_Prompts)
             TypeofMSG = "Prompt"
 
         ElseIf MoveUpDownContinue = "Pause" Then
-            CurrentLevel = CurrentLevel
             RepopulateStimulusDatabase = False
             If MotivatorFeedbackPromptList.Count > 0 Then
                 Dim randomNumber As New Random
@@ -265,7 +260,6 @@ Partial Public Class StimulusWindow
             TypeofMSG = "Prompt"
 
         ElseIf MoveUpDownContinue = "Break" Then
-            CurrentLevel = CurrentLevel
             RepopulateStimulusDatabase = False
             PromptMSG = ("Good work! Take a Short break now" + Close_Prompts)
             ' For an Integer, "<> Nothing" means nonzero. With a timed break the message has no
@@ -286,7 +280,6 @@ Partial Public Class StimulusWindow
         ElseIf MoveUpDownContinue = "BiofeedbackPrompt" Then
 
 
-            CurrentLevel = CurrentLevel
             RepopulateStimulusDatabase = False
             PromptMSG = (BiofeedbackPromptMSG + Close_Prompts)
             TypeofMSG = "Prompt"

@@ -322,12 +322,10 @@ Partial Public Class StimulusWindow
 
     Sub ChangeWord()
 
-        Dim BTest As String = ""
-
-        BTest = "Feedback Frequency - " & BiofeedbackPromptFreqPercentage
+        Dim FeedbackFrequencyText As String = "Feedback Frequency - " & BiofeedbackPromptFreqPercentage
 
         ChangeNumberLabel("Current Profile - " & ProfileName & vbCrLf & "Previous Word - " & PreviousWord & vbCrLf & "Response - " & Response & vbCrLf & "--------------------" & vbCrLf & "Current Word # - " & Iteration & vbCrLf & "Order of Elicitation - " & OrderofElicitation & vbCrLf & "Frequency - " & FrequencyDescriptive & vbCrLf & "Mode - " & ModeDescriptive & vbCrLf &
-         "Complexity - " & ComplexityLevelDescriptive & vbCrLf & BTest)
+         "Complexity - " & ComplexityLevelDescriptive & vbCrLf & FeedbackFrequencyText)
 
         Word = My.Application.OutputDataSet.Tables(0).Rows(Iteration - 1).Item(My.Application.ColWord)
         Consonantal = My.Application.OutputDataSet.Tables(0).Rows(Iteration - 1).Item(My.Application.ColCV)
@@ -336,7 +334,6 @@ Partial Public Class StimulusWindow
         Complexity = My.Application.OutputDataSet.Tables(0).Rows(Iteration - 1).Item(My.Application.ColComplexity)
         Backness = My.Application.OutputDataSet.Tables(0).Rows(Iteration - 1).Item(My.Application.ColBackness)
         Category = My.Application.OutputDataSet.Tables(0).Rows(Iteration - 1).Item(My.Application.ColCategory)
-        Target = My.Application.OutputDataSet.Tables(0).Rows(Iteration - 1).Item(My.Application.ColTarget)
         Subcategory = My.Application.OutputDataSet.Tables(0).Rows(Iteration - 1).Item(My.Application.ColSubCategory)
 
         Label_Aux_MSG.Content = ""
