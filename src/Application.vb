@@ -174,7 +174,7 @@ Class Application
     Public Col_Height As String = "Height"
 
 
-    Public Height As String
+    Public SubjectHeight As String
     Public Subject As String
     Public CurrentlySelectedProfile As String
 

@@ -6,7 +6,7 @@ Public Class InputText
 
     Private Sub Button_OK_Click(sender As Object, e As RoutedEventArgs) Handles Button_OK.Click
         My.Application.Subject = TextBox_Subject.Text
-        My.Application.Height = TextBox_Height.Text
+        My.Application.SubjectHeight = TextBox_Height.Text
         Me.Close()
     End Sub
 

@@ -288,8 +288,8 @@ Partial Public Class StimulusWindow
     Public Sub RandomizeKRFeedbacks()
         KRFeedbackList_Random.Clear()
         If KRFeedback <> Nothing Then
-            KRFeedbackFeedbackFreq = Val(FrequencyDescriptive)
-            KRFeedbackList_Random.AddRange(DrawTrials(ComingBlockTrials(), KRFeedbackFeedbackFreq))
+            KRFeedbackFreq = Val(FrequencyDescriptive)
+            KRFeedbackList_Random.AddRange(DrawTrials(ComingBlockTrials(), KRFeedbackFreq))
         End If
     End Sub
 

@@ -294,7 +294,7 @@ Partial Public Class StimulusWindow
         DSet.Tables(0).Rows(RowNumber).Item(My.Application.Col_BiofeedbackPromptFreq) = Math.Truncate(BiofeedbackPromptFreqPercentage)
 
         DSet.Tables(0).Rows(RowNumber).Item(My.Application.Col_TonePresented) = TonePresented
-        DSet.Tables(0).Rows(RowNumber).Item(My.Application.Col_Height) = Height
+        DSet.Tables(0).Rows(RowNumber).Item(My.Application.Col_Height) = SubjectHeight
 
         DSet.AcceptChanges()
 

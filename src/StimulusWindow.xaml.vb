@@ -58,7 +58,7 @@ Partial Public Class StimulusWindow
     Dim TonePresented As String
     Dim StartofBlock As Integer = 0
     Dim InBreak As Boolean = False
-    Dim Height As String = ""
+    Dim SubjectHeight As String = ""
     Dim Subject As String = ""
     Dim SimulatedRunTF As Boolean
     Dim PercentCorrectSim As Integer
@@ -75,7 +75,7 @@ Partial Public Class StimulusWindow
     Dim ReinforcementPoint As Integer
 
     Dim PauseafterBlockPoint As Integer
-    Dim KRFeedbackFeedbackFreq As Integer
+    Dim KRFeedbackFreq As Integer
     Dim PauseafterBlockPrompt As String
     Dim KPFeedbackPoint As Integer
     Dim KPFeedback_1 As String
@@ -345,7 +345,7 @@ Partial Public Class StimulusWindow
 
             Dim Answer_id As New InputText
             Answer_id.ShowDialog()
-            Height = My.Application.Height
+            SubjectHeight = My.Application.SubjectHeight
             Subject = My.Application.Subject
         Else
             Subject = ProfileName
