@@ -408,20 +408,20 @@ Partial Public Class StimulusWindow
 
         If StimType = "Sentence" Then
             CurrentSentence = SentenceDataSet.Tables(0).Rows(CurrentSentenceRow).Item(0)
-            Stimulus = CurrentSentence.Replace("[WORD]", Chr(34) & Word & Chr(34))
+            Stimulus = CurrentSentence.Replace("[WORD]", ControlChars.Quote & Word & ControlChars.Quote)
 
             ' The word opens the sentence, so the letter after the quote is upper-cased. The
             ' template "[WORD] is red" with "cat" gives "Cat" in quotes followed by " is red".
             ' This needs at least two characters.
-            If Stimulus.First = Chr(34) Then
+            If Stimulus.First = ControlChars.Quote Then
                 Dim SecondChar As String = Stimulus.ElementAt(1)
                 Stimulus = Stimulus.Remove(0, 2)
-                Stimulus = Chr(34) & SecondChar.ToUpper() & Stimulus
+                Stimulus = ControlChars.Quote & SecondChar.ToUpper() & Stimulus
             End If
 
         ElseIf StimType = "Phrase" Then
             CurrentSentence = SentenceDataSet.Tables(0).Rows(CurrentSentenceRow).Item(0)
-            Stimulus = CurrentSentence.Replace("[WORD]", Chr(34) & Word & Chr(34))
+            Stimulus = CurrentSentence.Replace("[WORD]", ControlChars.Quote & Word & ControlChars.Quote)
         Else : CurrentSentence = ""
             Stimulus = Word
         End If
