@@ -335,7 +335,6 @@ Partial Public Class StimulusWindow
     End Sub
     Public Sub Input()
         'Description: Initiates each iteration one patient response cycle. One One iteration contains from presenting one stimulus to displaying correct/incorrect. Certain aspects are included for breaks and producing auditory feedback and other customized options.  
-        Dim ContinueLoop As Boolean = False
         ' Each call first records the response to the trial before the current one (Iteration -
         ' 1). No row is written while FirstTrial is True.
         If Iteration > 0 And FirstTrial = False Then
@@ -385,7 +384,6 @@ Partial Public Class StimulusWindow
                             SelfEvalPromptList.Remove(SelfEvalPrompt)
                             SelfEvalMSGPrompt = True
                             Self_EvalMSG_YN = "Y"
-                            ContinueLoop = True
                             TypeofMSG = "Self_Eval"
                             Exit For
                         End If

@@ -163,7 +163,6 @@ Partial Public Class StimulusWindow
         'so in the datasets the updown complexity level Up and down is changed then the full database is recopied to the stimulusdatatable
         Dim RepopulateStimulusDatabase As Boolean
 
-        Dim ProfilePath As String = My.Application.ProfilesFolder & ProfileName
         Dim PromptMSG As String = Nothing
         Dim RepopulateUP As String
         Dim RepopulateDOWN As String
